@@ -10,7 +10,7 @@ Public Class BreakpointTest
 
     <TestFixtureSetUp()> _
     Public Sub FixtureInit()
-        editorTester = EditorWrapper.GetEditorTester()
+        editorTester = EditorWrapper.GetInstance().GetEditorControl()
         ' Read once, before any test moves the cursor, so every TearDown returns to the position
         ' the editor had before the fixture ran.
         restoreLine = editorTester.GetCursorLinePosition()
@@ -18,7 +18,7 @@ Public Class BreakpointTest
 
     <SetUp()> _
     Public Sub Init()
-        editorTester = EditorWrapper.GetEditorTester()
+        editorTester = EditorWrapper.GetInstance().GetEditorControl()
         ' Clearing first means IsBreakpointSet sees only what this test set.
         editorTester.RemoveAllBreakpoints()
         editorTester.SetSelectionPosInLine( initialLine, 1 )
@@ -32,12 +32,12 @@ Public Class BreakpointTest
 
     <Test()> _
     Public Sub ValidBreakpoint()
-        EditorWrapper.InitialiseActiveSession()
+        EditorWrapper.GetInstance().InitialiseActiveSession()
         ' Fetched again after the session switch instead of reusing the tester from Init.
-        editorTester = EditorWrapper.GetEditorTester()
+        editorTester = EditorWrapper.GetInstance().GetEditorControl()
         editorTester.SetBreakpoint(12)
         Assert.IsTrue( editorTester.IsBreakpointSet(12) )
-        EditorWrapper.InitialiseInactiveSession()
+        EditorWrapper.GetInstance().InitialiseInactiveSession()
     End Sub
 
     <Test()> _
@@ -48,13 +48,13 @@ Public Class BreakpointTest
 
     <Test()> _
     Public Sub ToggleBreakpoint()
-        EditorWrapper.InitialiseActiveSession()
-        editorTester = EditorWrapper.GetEditorTester()
+        EditorWrapper.GetInstance().InitialiseActiveSession()
+        editorTester = EditorWrapper.GetInstance().GetEditorControl()
         editorTester.SetBreakpoint(12)
         Assert.IsTrue( editorTester.IsBreakpointSet(12) )
         editorTester.RemoveBreakpoint(12)
         Assert.IsFalse( editorTester.IsBreakpointSet(12) )
-        EditorWrapper.InitialiseInactiveSession()
+        EditorWrapper.GetInstance().InitialiseInactiveSession()
     End Sub
 
 End Class

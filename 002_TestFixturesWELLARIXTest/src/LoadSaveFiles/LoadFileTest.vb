@@ -13,13 +13,13 @@ Public Class LoadFileTest
     Private initialDirectory As String
 
     <TestFixtureSetUp()> Sub FixtureInit()
-        editorTester = EditorWrapper.GetEditorTester()
+        editorTester = EditorWrapper.GetInstance().GetEditorControl()
     End Sub
 
     <TestFixtureTearDown()> Sub DeInit()
         editorTester.SelectAll()
         editorTester.DeleteSelection()
-        EditorWrapper.ReinitialiseSession()
+        EditorWrapper.GetInstance().ReinitialiseSession()
     End Sub
 
     ''' <summary>
@@ -33,7 +33,7 @@ Public Class LoadFileTest
     <Test(), Ignore> Public Sub LoadCrlfFile()
         Dim row As Integer
         Dim fileToLoad As String
-        fileToLoad = EditorWrapper.ByteArrayToTempFile(My.Resources.crlf_test)
+        fileToLoad = Util.ByteArrayToTempFile(My.Resources.crlf_test)
         Assert.IsTrue(editorTester.LoadFromFile(fileToLoad))
         System.IO.File.Delete(fileToLoad)
 
@@ -66,7 +66,7 @@ Public Class LoadFileTest
     <Test(), Category("LongTests"), Ignore> Public Sub LoadLongLines()
         Dim fileToLoad As String
         Dim column As Integer
-        fileToLoad = EditorWrapper.ByteArrayToTempFile(My.Resources.long_lines)
+        fileToLoad = Util.ByteArrayToTempFile(My.Resources.long_lines)
         Assert.IsTrue(editorTester.LoadFromFile(fileToLoad))
         System.IO.File.Delete(fileToLoad)
 
@@ -83,7 +83,7 @@ Public Class LoadFileTest
     <Test()> <Ignore> <Category("LongTests")> Public Sub LoadManyLines()
         Dim fileToLoad As String
         Dim line As Integer
-        fileToLoad = EditorWrapper.ByteArrayToTempFile(My.Resources.many_lines)
+        fileToLoad = Util.ByteArrayToTempFile(My.Resources.many_lines)
         Assert.IsTrue(editorTester.LoadFromFile(fileToLoad))
         System.IO.File.Delete(fileToLoad)
 
@@ -97,7 +97,7 @@ Public Class LoadFileTest
     <Test(), Ignore> Public Sub SaveTabbedFile()
         Dim fileToLoad As String
         Dim fileToSave As String
-        fileToLoad = EditorWrapper.ByteArrayToTempFile(My.Resources.tabs)
+        fileToLoad = Util.ByteArrayToTempFile(My.Resources.tabs)
         Assert.IsTrue(editorTester.LoadFromFile(fileToLoad))
         System.IO.File.Delete(fileToLoad)
 
@@ -130,7 +130,7 @@ Public Class LoadFileTest
         Dim column As Integer, row As Integer
 
         Dim fileToLoad As String
-        fileToLoad = EditorWrapper.ByteArrayToTempFile(My.Resources.tabs)
+        fileToLoad = Util.ByteArrayToTempFile(My.Resources.tabs)
         Assert.IsTrue(editorTester.LoadFromFile(fileToLoad))
         System.IO.File.Delete(fileToLoad)
 

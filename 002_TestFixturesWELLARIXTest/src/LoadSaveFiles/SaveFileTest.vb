@@ -15,7 +15,7 @@ Public Class SaveFileTest
         editorTester.DeleteSelection()
 
         Dim tmpFilename As String
-        tmpFilename = EditorWrapper.ByteArrayToTempFile(byteArray)
+        tmpFilename = Util.ByteArrayToTempFile(byteArray)
 
         editorTester.LoadFromFile(tmpFilename)
 
@@ -23,12 +23,12 @@ Public Class SaveFileTest
     End Sub
 
     <TestFixtureSetUp()> Public Sub FixtureInit()
-        editorTester = EditorWrapper.GetEditorTester()
+        editorTester = EditorWrapper.GetInstance().GetEditorControl()
     End Sub
 
 
     <TestFixtureTearDown()> Public Sub FixtureDeInit()
-        EditorWrapper.ReinitialiseSession()
+        EditorWrapper.GetInstance().ReinitialiseSession()
         System.Threading.Thread.Sleep(3000)
     End Sub
 
@@ -130,7 +130,7 @@ Public Class SaveFileTest
 
     <Test(), Ignore()>
     Public Sub SaveToBackendMockHardBreak()
-        editorTester = EditorWrapper.GetEditorTester()
+        editorTester = EditorWrapper.GetInstance().GetEditorControl()
         PrepareTextForSaving(My.Resources.hardbreak_test)
 
         editorTester.SaveToBackendMock()

@@ -115,6 +115,26 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Byte[].
         '''</summary>
+        Friend ReadOnly Property long_lines() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("long_lines", resourceCulture)
+                Return CType(obj, Byte())
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized resource of type System.Byte[].
+        '''</summary>
+        Friend ReadOnly Property many_lines() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("many_lines", resourceCulture)
+                Return CType(obj, Byte())
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized resource of type System.Byte[].
+        '''</summary>
         Friend ReadOnly Property rogue_new_line() As Byte()
             Get
                 Dim obj As Object = ResourceManager.GetObject("rogue_new_line", resourceCulture)
