@@ -5,7 +5,8 @@ cd "$(dirname "$0")"
 dotnet build -c Release FenmeRexAndFixtures.slnx
 out=bin/Release/net48
 status=0
-nunit-console -nologo -xml=TestResult.xml tests/FenmeRex.Tests/$out/FenmeRex.Tests.dll || status=1
+nunit-console -nologo -xml=TestResult.xml tests/FenmeRex.Tests/$out/FenmeRex.Tests.dll \
+  tests/TestFixtures.Tests/$out/TestFixtures.Tests.dll || status=1
 grep -o '<test-results [^>]*' TestResult.xml | sed -E 's/.* total="([0-9]+)" errors="([0-9]+)" failures="([0-9]+)".*/\1 \2 \3/' |
   { read total errors failures; echo "tests: $((total - errors - failures)) passed, $((errors + failures)) failed"; }
 exit $status
