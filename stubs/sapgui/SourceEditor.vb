@@ -39,11 +39,12 @@ Public Class SourceEditor
     Private firstVisible As Integer = 1
     Private clipboard As String = ""
     Private clipboardBlock As Boolean
-    Private ReadOnly ring As New List(Of String)
+    Private ReadOnly ring As New List(Of Tuple(Of String, Boolean))
     Private mockStream As Byte() = {}
     Private lineFeedStyle As Integer
     Private ReadOnly settings As New Dictionary(Of String, String)
     Private lastFind As Object()
+    Private scopeRows As Integer()
     Private searchActive As Boolean, searchUp As Boolean, searchText As String = ""
     Private searchRow, searchCol As Integer
     Private autoCompleteOpenedAt As Date?
@@ -365,9 +366,10 @@ Public Class SourceEditor
         MoveTo(r, c)
     End Sub
 
+    ''' <summary>Selects up to (r2, c2), not including it; the cursor stands at the start.</summary>
     Public Sub SelectRange(ByVal r1 As Integer, ByVal c1 As Integer, ByVal r2 As Integer, ByVal c2 As Integer)
-        MoveTo(r1, c1)
-        MoveTo(r2, c2, True)
+        MoveTo(r2, c2)
+        MoveTo(r1, c1, True)
     End Sub
 
     Public Sub SelectBlockRange(ByVal r1 As Integer, ByVal c1 As Integer, ByVal r2 As Integer, ByVal c2 As Integer)
@@ -607,12 +609,25 @@ Public Class SourceEditor
         End If
     End Sub
 
+    ''' <summary>Moves the selected lines (or the cursor line) one line up or down, marks and all.</summary>
+    Private Sub MoveLines(ByVal offset As Integer)
+        Dim r1, c1, r2, c2 As Integer
+        Selection(r1, c1, r2, c2)
+        If r1 + offset < 1 OrElse r2 + offset > lines.Count OrElse Not BeginStep() Then Return
+        Dim moved As List(Of Line) = lines.GetRange(r1 - 1, r2 - r1 + 1)
+        lines.RemoveRange(r1 - 1, r2 - r1 + 1)
+        lines.InsertRange(r1 - 1 + offset, moved)
+        moved.ForEach(Sub(l) l.Modified = True)
+        row += offset
+        anchorRow += offset
+    End Sub
+
     Public Sub MoveLineUp()
-        If row > 1 Then TransposeLine() : MoveTo(row - 1, col)
+        MoveLines(-1)
     End Sub
 
     Public Sub MoveLineDown()
-        If row < lines.Count Then MoveTo(row + 1, col) : TransposeLine()
+        MoveLines(1)
     End Sub
 
     Public Sub UpperCase()
@@ -633,9 +648,9 @@ Public Class SourceEditor
         EditSelection(Function(t) Regex.Replace(t.ToLower(), "\b\w", Function(m) m.Value.ToUpper()))
     End Sub
 
-    ''' <summary>The first letter upper case, the rest lower.</summary>
+    ''' <summary>The first letter of each sentence upper case, the rest lower.</summary>
     Public Sub Sentencize()
-        EditSelection(Function(t) Regex.Replace(t.ToLower(), "^\W*\w", Function(m) m.Value.ToUpper()))
+        EditSelection(Function(t) Regex.Replace(t.ToLower(), "(?:^|[.!?]\s)\W*\w", Function(m) m.Value.ToUpper()))
     End Sub
 
     ''' <summary>Undo(-1) takes back one step; Undo(n) goes back to undo position n.</summary>
@@ -682,8 +697,8 @@ Public Class SourceEditor
         If Not HasSelection() Then Return
         clipboard = GetSelectedText()
         clipboardBlock = block
-        ring.Remove(clipboard)
-        ring.Insert(0, clipboard)
+        ring.Remove(Tuple.Create(clipboard, block))
+        ring.Insert(0, Tuple.Create(clipboard, block))
     End Sub
 
     Public Sub ClipboardCut()
@@ -712,10 +727,11 @@ Public Class SourceEditor
     ''' <summary>Pastes entry n (1 = most recent) of the clipboard ring, which moves to the front.</summary>
     Public Sub ClipboardRingPaste(ByVal n As Integer)
         If n < 1 OrElse n > ring.Count Then Return
-        clipboard = ring(n - 1)
+        Dim entry = ring(n - 1)
         ring.RemoveAt(n - 1)
-        ring.Insert(0, clipboard)
-        clipboardBlock = False
+        ring.Insert(0, entry)
+        clipboard = entry.Item1
+        clipboardBlock = entry.Item2
         ClipboardPaste()
     End Sub
 
@@ -741,11 +757,18 @@ Public Class SourceEditor
         Return New Regex(p, If(matchCase, RegexOptions.None, RegexOptions.IgnoreCase))
     End Function
 
-    ''' <summary>The rows that a search covers: the selected lines with scope selection, else all.</summary>
+    ''' <summary>
+    ''' The rows that a search covers: with scope selection, the lines of a selection over several
+    ''' lines, kept while a match is selected or replaced; else all.
+    ''' </summary>
     Private Sub Scope(ByVal scopeSelection As Boolean, ByRef r1 As Integer, ByRef r2 As Integer)
         Dim c1, c2 As Integer
-        r1 = 1 : r2 = lines.Count
-        If scopeSelection AndAlso HasSelection() Then Selection(r1, c1, r2, c2)
+        Selection(r1, c1, r2, c2)
+        If scopeSelection AndAlso r2 > r1 Then scopeRows = {r1, r2}
+        If Not scopeSelection OrElse scopeRows Is Nothing Then scopeRows = {1, lines.Count}
+        r1 = Math.Min(scopeRows(0), lines.Count)
+        r2 = Math.Min(scopeRows(1), lines.Count)
+        If Not scopeSelection Then scopeRows = Nothing
     End Sub
 
     ''' <summary>Selects the next match after (or, searching up, before) the position, wrapping round.</summary>
@@ -798,7 +821,7 @@ Public Class SourceEditor
             DeleteSelected()
             Insert(re.Replace(selected, Replacement(regExp, replaceWith)))
         End If
-        Return FindNext(matchCase, wholeWord, regExp, up, hiddenText, False, incremental, value)
+        Return FindNext(matchCase, wholeWord, regExp, up, hiddenText, scopeSelection, incremental, value)
     End Function
 
     Public Function ReplaceAll(ByVal matchCase As Boolean, ByVal wholeWord As Boolean, ByVal regExp As Boolean, ByVal up As Boolean,
@@ -815,7 +838,7 @@ Public Class SourceEditor
         Return count
     End Function
 
-    ''' <summary>Bookmarks every line with a match and counts the matches.</summary>
+    ''' <summary>Bookmarks every line with a match, counts the matches and puts the cursor at the start.</summary>
     Public Function MarkAll(ByVal matchCase As Boolean, ByVal wholeWord As Boolean, ByVal regExp As Boolean, ByVal up As Boolean,
                             ByVal hiddenText As Boolean, ByVal scopeSelection As Boolean, ByVal incremental As Boolean, ByVal value As String) As Integer
         Dim re As Regex = Pattern(matchCase, wholeWord, regExp, value)
@@ -826,6 +849,7 @@ Public Class SourceEditor
             If n > 0 Then lines(r - 1).Bookmark = True
             count += n
         Next
+        MoveTo(r1, 1)
         Return count
     End Function
 
@@ -870,7 +894,7 @@ Public Class SourceEditor
     End Sub
 
     Public Function IsBookmark(ByVal r As Integer) As Boolean
-        Return r >= 1 AndAlso r <= lines.Count AndAlso (lines(r - 1).Bookmark OrElse lines(r - 1).Number >= 0)
+        Return r >= 1 AndAlso r <= lines.Count AndAlso lines(r - 1).Bookmark
     End Function
 
     Public Function GetNumberedBookmarks(ByVal r As Integer) As Integer

@@ -3,7 +3,7 @@ Public Class ResourcesTest
 
     ' Every property of the fixtures' My.Resources module, read through the module itself.
     <Test()> Public Sub EveryResourceLoads()
-        Dim resources As Type = GetType(Global.TestFixtures.EditorWrapper).Assembly.GetTypes().Single(Function(t) t.FullName.EndsWith("My.Resources.Resources"))
+        Dim resources As Type = GetType(EditorWrapper).Assembly.GetTypes().Single(Function(t) t.FullName.EndsWith("My.Resources.Resources"))
         Dim names As New List(Of String)
         For Each prop In resources.GetProperties(Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
             If prop.PropertyType Is GetType(String) OrElse prop.PropertyType Is GetType(Byte()) Then

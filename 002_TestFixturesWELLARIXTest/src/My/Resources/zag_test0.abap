@@ -333,7 +333,7 @@ module pbo output.
   set pf-status 'MAIN'.
   if container_1 is initial.
     create object container_1
-        exporting container_name = 'CONTAINER_1'.
+        exporting container_name = 'CUSTOM_AREA'.
     create object editor
         exporting parent = container_1.
     call method editor->initialize. " container_1 is ready
