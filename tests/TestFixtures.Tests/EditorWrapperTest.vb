@@ -34,10 +34,13 @@ Public Class EditorWrapperTest
 
     <Test()> Public Sub InitialiseInactiveSessionReturnsToZagTest0()
         Dim wrapper As EditorWrapper = EditorWrapper.GetInstance()
+        Dim editor As Object = wrapper.GetEditorControl()
+        ' An unsaved edit makes leaving ask; the wrapper answers "no", so the edit is dropped.
+        editor.InsertText("*", 9, 1)
         wrapper.InitialiseActiveSession()
         wrapper.InitialiseInactiveSession()
-        Dim editor As Object = wrapper.GetEditorControl()
         Assert.AreEqual("report  zag_test0.", editor.GetLineText(8))
+        Assert.AreEqual("", editor.GetLineText(9))
         ' ZAG_TEST0 opens for change and takes no breakpoints until it is activated.
         editor.SetBreakpoint(8)
         Assert.IsFalse(editor.IsBreakpointSet(8))
