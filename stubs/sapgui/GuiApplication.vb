@@ -9,18 +9,16 @@ Public Class GuiApplication
     Public ReadOnly Property Connections As New List(Of Object)
 
     Public Function OpenConnection(ByVal description As String) As Object
-        Dim connection As New GuiConnection(description, Me)
+        Dim connection As New GuiConnection(Me)
         Connections.Add(connection)
         Return connection
     End Function
 End Class
 
 Public Class GuiConnection
-    Public ReadOnly Property Description As String
     Public ReadOnly Property Children As New List(Of Object)
 
-    Friend Sub New(ByVal description As String, ByVal application As GuiApplication)
-        Me.Description = description
+    Friend Sub New(ByVal application As GuiApplication)
         Dim session As New GuiSession(application)
         Children.Add(session)
         ' Logging on completes at once: the session's user is the one running this process.
@@ -33,7 +31,6 @@ Public Class GuiSessionInfo
 End Class
 
 Friend Class AbapProgram
-    Public Title, ProgramType, Status, Application As String
     Public Source As Byte() = {}
     Public Active As Boolean
 End Class
@@ -57,12 +54,13 @@ Public Class GuiComponent
         End Set
     End Property
 
+    ''' <summary>A combo box's key is kept as its text.</summary>
     Public Property Key As String
         Get
-            Return session.GetField(Id)
+            Return Text
         End Get
         Set(ByVal value As String)
-            session.SetField(Id, value)
+            Text = value
         End Set
     End Property
 
@@ -163,11 +161,9 @@ Public Class GuiSession
                     editor.BreakpointsAllowed = True
                 End If
             Case "wnd[2]/tbar[0]/btn[7]"
-                ' Saved as a local object: the program is created with its attributes and opened.
+                ' Saved as a local object: the program is created and opened.
                 popups.Clear()
-                application.Programs(name) = New AbapProgram With {
-                    .Title = GetField("wnd[1]/usr/txtRS38M-REPTI"), .ProgramType = GetField("wnd[1]/usr/cmbTRDIR-SUBC"),
-                    .Status = GetField("wnd[1]/usr/cmbTRDIR-RSTAT"), .Application = GetField("wnd[1]/usr/cmbRSAHD-APPL")}
+                application.Programs(name) = New AbapProgram
                 Open(name, False)
             Case "wnd[0]/tbar[0]/btn[11]"
                 Save()

@@ -161,13 +161,17 @@ Public Class SourceEditor
         Return String.Join(vbCrLf, parts)
     End Function
 
+    Private Shared Function SplitLines(ByVal value As String) As String()
+        Return Regex.Split(value, "\r\n|\r|\n")
+    End Function
+
     ''' <summary>
     ''' Replaces the text from (r1, c1) up to (r2, c2) by value and puts the cursor after it. The first
     ''' line keeps its marks; the other replaced lines go with theirs.
     ''' </summary>
     Private Sub ReplaceRange(ByVal r1 As Integer, ByVal c1 As Integer, ByVal r2 As Integer, ByVal c2 As Integer, ByVal value As String)
         Dim tail As String = Text(r2).Substring(c2 - 1)
-        Dim parts As String() = Regex.Split(value, "\r\n|\r|\n")
+        Dim parts As String() = SplitLines(value)
         lines.RemoveRange(r1, r2 - r1)
         Dim first As Line = lines(r1 - 1)
         first.Text = first.Text.Substring(0, c1 - 1) & parts(0)
@@ -179,6 +183,16 @@ Public Class SourceEditor
         Dim endCol As Integer = last.Text.Length + 1
         last.Text &= tail
         MoveTo(r1 + parts.Length - 1, endCol)
+    End Sub
+
+    Private Function Indent(ByVal r As Integer) As String
+        Return Text(r).Substring(0, Text(r).Length - Text(r).TrimStart().Length)
+    End Function
+
+    ''' <summary>Inserts value at (r, c) of that line only, padding a short line with spaces.</summary>
+    Private Sub InsertInLine(ByVal r As Integer, ByVal c As Integer, ByVal value As String)
+        lines(r - 1).Text = Text(r).PadRight(c - 1).Insert(c - 1, value)
+        lines(r - 1).Modified = True
     End Sub
 
     Private Sub Insert(ByVal value As String)
@@ -249,7 +263,7 @@ Public Class SourceEditor
 
     Public Function LoadFromByteArray(ByVal data As Byte()) As Boolean
         Dim content As String = System.Text.Encoding.UTF8.GetString(data)
-        Dim parts As New List(Of String)(Regex.Split(content, "\r\n|\r|\n"))
+        Dim parts As New List(Of String)(SplitLines(content))
         If parts.Count > 1 AndAlso parts(parts.Count - 1) = "" Then parts.RemoveAt(parts.Count - 1)
         lines = parts.Select(Function(t) New Line(t)).ToList()
         steps.Clear()
@@ -403,8 +417,8 @@ Public Class SourceEditor
 
     ''' <summary>Home goes to the first non-blank character, or to column 1 from there.</summary>
     Public Sub MoveCursorLineHome()
-        Dim indent As Integer = Text(row).Length - Text(row).TrimStart().Length + 1
-        MoveTo(row, If(col = indent, 1, indent))
+        Dim first As Integer = Indent(row).Length + 1
+        MoveTo(row, If(col = first, 1, first))
     End Sub
 
     Public Sub MoveWordRight()
@@ -516,7 +530,7 @@ Public Class SourceEditor
         End If
         autoCompleteOpenedAt = Nothing
         If code = 13 Then
-            Dim indent As String = Text(row).Substring(0, Text(row).Length - Text(row).TrimStart().Length)
+            Dim indent As String = Me.Indent(row)
             If Not BeginStep() Then Return
             If HasSelection() Then DeleteSelected()
             Insert(vbCrLf)
@@ -552,8 +566,7 @@ Public Class SourceEditor
             Selection(r1, c1, r2, c2)
             If Not BeginStep() Then Return
             For r = r1 To r2
-                lines(r - 1).Text = Text(r).PadRight(c1 - 1).Insert(c1 - 1, Space(TabWidth))
-                lines(r - 1).Modified = True
+                InsertInLine(r, c1, Space(TabWidth))
             Next
         Else
             EditLines(Function(t) Space(TabWidth) & t)
@@ -718,8 +731,7 @@ Public Class SourceEditor
         Dim parts As String() = clipboard.Split({vbCrLf}, StringSplitOptions.None)
         For i = 0 To parts.Length - 1
             If r + i > lines.Count Then lines.Add(New Line(""))
-            lines(r + i - 1).Text = Text(r + i).PadRight(c - 1).Insert(c - 1, parts(i))
-            lines(r + i - 1).Modified = True
+            InsertInLine(r + i, c, parts(i))
         Next
         MoveTo(r, c + parts(0).Length)
     End Sub
@@ -764,11 +776,11 @@ Public Class SourceEditor
     Private Sub Scope(ByVal scopeSelection As Boolean, ByRef r1 As Integer, ByRef r2 As Integer)
         Dim c1, c2 As Integer
         Selection(r1, c1, r2, c2)
-        If scopeSelection AndAlso r2 > r1 Then scopeRows = {r1, r2}
-        If Not scopeSelection OrElse scopeRows Is Nothing Then scopeRows = {1, lines.Count}
-        r1 = Math.Min(scopeRows(0), lines.Count)
-        r2 = Math.Min(scopeRows(1), lines.Count)
         If Not scopeSelection Then scopeRows = Nothing
+        If scopeSelection AndAlso r2 > r1 Then scopeRows = {r1, r2}
+        Dim rows As Integer() = If(scopeRows, {1, lines.Count})
+        r1 = Math.Min(rows(0), lines.Count)
+        r2 = Math.Min(rows(1), lines.Count)
     End Sub
 
     ''' <summary>Selects the next match after (or, searching up, before) the position, wrapping round.</summary>
@@ -797,8 +809,7 @@ Public Class SourceEditor
         Dim r1, c1, r2, c2, s1, s2 As Integer
         Selection(r1, c1, r2, c2)
         Scope(scopeSelection, s1, s2)
-        Return If(up, Find(Pattern(matchCase, wholeWord, regExp, value), True, r1, c1, s1, s2),
-                      Find(Pattern(matchCase, wholeWord, regExp, value), False, r2, c2, s1, s2))
+        Return Find(Pattern(matchCase, wholeWord, regExp, value), up, If(up, r1, r2), If(up, c1, c2), s1, s2)
     End Function
 
     ''' <summary>Repeats the last search, with its options, for the text.</summary>
@@ -817,7 +828,8 @@ Public Class SourceEditor
                             ByVal value As String, ByVal replaceWith As String) As Boolean
         Dim re As Regex = Pattern(matchCase, wholeWord, regExp, value)
         Dim selected As String = GetSelectedText()
-        If HasSelection() AndAlso Not block AndAlso re.Match(selected).Length = selected.Length AndAlso re.IsMatch(selected) AndAlso BeginStep() Then
+        Dim m As Match = re.Match(selected)
+        If HasSelection() AndAlso Not block AndAlso m.Success AndAlso m.Length = selected.Length AndAlso BeginStep() Then
             DeleteSelected()
             Insert(re.Replace(selected, Replacement(regExp, replaceWith)))
         End If
@@ -912,13 +924,17 @@ Public Class SourceEditor
         If i >= 0 Then MoveTo(i + 1, 1)
     End Sub
 
+    Private Function Bookmarked() As List(Of Integer)
+        Return Enumerable.Range(1, lines.Count).Where(Function(r) IsBookmark(r)).ToList()
+    End Function
+
     Public Sub GoNextBookMark()
-        Dim marked = Enumerable.Range(1, lines.Count).Where(Function(r) IsBookmark(r)).ToList()
+        Dim marked = Bookmarked()
         If marked.Count > 0 Then MoveTo(If(marked.Cast(Of Integer?).FirstOrDefault(Function(r) r > row), marked(0)), 1)
     End Sub
 
     Public Sub GoPreviousBookmark()
-        Dim marked = Enumerable.Range(1, lines.Count).Where(Function(r) IsBookmark(r)).ToList()
+        Dim marked = Bookmarked()
         If marked.Count > 0 Then MoveTo(If(marked.Cast(Of Integer?).LastOrDefault(Function(r) r < row), marked(marked.Count - 1)), 1)
     End Sub
 
