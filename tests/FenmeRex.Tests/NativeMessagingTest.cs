@@ -1,8 +1,10 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.IO.Pipes;
 using System.Linq;
 using System.Text;
+using System.Threading.Tasks;
 using Microsoft.Win32;
 using NUnit.Framework;
 
@@ -48,6 +50,7 @@ namespace FenmeRex.Tests
             {
                 process.StandardOutput.BaseStream.CopyTo(output);
                 process.WaitForExit();
+                Assert.AreEqual(0, process.ExitCode);
                 return output.ToArray();
             }
         }
@@ -98,10 +101,24 @@ namespace FenmeRex.Tests
         }
 
         [Test]
-        public void ALineWithoutMarkersGivesNoFrame()
+        public void ALineWithoutMarkersGivesTheErrorFrame()
         {
             StartLogon("no markers here");
-            StringAssert.StartsWith("Error in SendMessage, info:", Encoding.UTF8.GetString(RunFenmeRex()));
+            Assert.AreEqual(Frame("{ \"text\" : \"error\"}"), RunFenmeRex());
+        }
+
+        [Test]
+        public void APipeClosedBeforeALineGivesNothingAndUsesUpTheTag()
+        {
+            StartLogon("t", "r", "s");
+            Tag = "1151";
+            using (var server = new NamedPipeServerStream("SAPExtNamedPipeEx" + logon.Id + "1111111111", PipeDirection.Out))
+            {
+                Task serve = Task.Run(() => { server.WaitForConnection(); server.Dispose(); });
+                CollectionAssert.IsEmpty(RunFenmeRex());
+                serve.Wait();
+            }
+            Assert.AreEqual("000", Tag);
         }
 
         [Test]

@@ -126,7 +126,7 @@ namespace FenmeRex
                     key.SetValue("SAPHelperExTag", "000");
                 }
             }
-            return new string(stdin.ToCharArray());
+            return stdin == null ? null : new string(stdin.ToCharArray());
         }
         #endregion
         #region Framing and sending an Error to the client
@@ -150,7 +150,7 @@ namespace FenmeRex
             }
             catch (Exception e)
             {
-                Console.Write("Error in SendErrorMessage, info:" + e.Message);
+                Console.Error.Write("Error in SendErrorMessage, info:" + e.Message);
             }
         }
         #endregion
@@ -164,8 +164,8 @@ namespace FenmeRex
                 String ServiceURL;
 
                 // The input is expected in the form Token={a}RedirectURL={b}ServiceURL={c}. A
-                // missing marker causes an index exception, which is caught below, and nothing is
-                // sent.
+                // missing marker causes an index exception, which is caught below, and the error
+                // frame is sent.
                 Token = Message.Split(new string[] { "Token={" }, StringSplitOptions.None)[1].Split(new string[] { "}RedirectURL={" }, StringSplitOptions.None)[0];
                 RedirectURL = Message.Split(new string[] { "Token={" }, StringSplitOptions.None)[1].Split(new string[] { "}RedirectURL={" }, StringSplitOptions.None)[1].Split(new string[] { "}ServiceURL={" }, StringSplitOptions.None)[0];
                 // The trailing character, the closing brace, is dropped. For "c}" the result is
@@ -175,7 +175,7 @@ namespace FenmeRex
                 //Recompose the message
                 Message = Token + "," + RedirectURL + "," + ServiceURL;
 
-                string message = "{ \"text\" : \"" + Message + "\"}";
+                string message = "{ \"text\" : \"" + Message.Replace("\\", "\\\\").Replace("\"", "\\\"") + "\"}";
                 byte[] bytes = Encoding.UTF8.GetBytes(message);
                 Stream stdout = Console.OpenStandardOutput();
                 // The length counts UTF-8 bytes, not characters, so non-ASCII text is framed
@@ -189,7 +189,9 @@ namespace FenmeRex
             }
             catch (Exception e)
             {
-                Console.Write("Error in SendMessage, info:" + e.Message);
+                Console.Error.Write("Error in SendMessage, info:" + e.Message);
+                Message = "error";
+                SendErrorMessage();
             }
         }
             #endregion
