@@ -109,12 +109,14 @@ Public Class AutoCompleteAPI
         editorTester.SetSelectionPosInLine(19, 2)
         editorTester.AutoComplete
 
-        ' Waits twice the configured tooltip delay, then keeps polling until the tooltip is
-        ' visible.
+        ' Waits twice the configured tooltip delay, then polls for as long again until the
+        ' tooltip is visible.
         delay = editorTester.GetAutoCompleteToolTipDelay * 2
         Thread.Sleep(delay)
         Do
-        Loop While Not editorTester.IsAutoCompleteToolTipVisible
+            Thread.Sleep(100)
+            delay -= 100
+        Loop While Not editorTester.IsAutoCompleteToolTipVisible AndAlso delay > 0
 
         str1 = editorTester.GetCurrentToolTipText
         str2 = "ABAP Keyword: DATA"

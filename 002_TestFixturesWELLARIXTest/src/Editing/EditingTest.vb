@@ -112,9 +112,9 @@ Namespace Editing
             editorTester.DeleteWord()
             editorTester.DeleteWord()
             editorTester.DeleteWord()
+            If Not mode Then editorTester.SetOverwriteMode(False)
             editorTester.SelectRange(27, 1, 27, 255)
             Assert.AreEqual("    false", editorTester.GetSelectedText)
-            If Not mode Then editorTester.SetOverwriteMode(False)
         End Sub
 
         <Test()> _

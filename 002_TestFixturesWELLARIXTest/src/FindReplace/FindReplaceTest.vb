@@ -550,7 +550,7 @@ Public Sub MockViewIncrementalSearchBackward()
 
       Assert.AreEqual("    methods add_doc", editorTester.GetLineText(58))
 
-
+      editorTester.ToggleStructureBlock(25)
       bSearchHiddenText = False
 
     End Sub

@@ -79,13 +79,12 @@ Public Class SaveFileTest
 
         Assert.AreEqual(Asc("-"), buffer(0))
         Assert.AreEqual(Asc("*"), buffer(1))
-        ' Here the break is expected as LF then 13, so "*&" again starts at offset 4.
+        ' Unix expects a one-byte break, a single LF, so "*&" starts at offset 3.
         Assert.AreEqual(Asc(vbLf), buffer(2))
-        Assert.AreEqual(13, buffer(3))
-        Assert.AreEqual(Asc("*"), buffer(4))
-        Assert.AreEqual(Asc("&"), buffer(5))
-        Assert.AreEqual(Asc(" "), buffer(6))
-        Assert.AreEqual(Asc("S"), buffer(7))
+        Assert.AreEqual(Asc("*"), buffer(3))
+        Assert.AreEqual(Asc("&"), buffer(4))
+        Assert.AreEqual(Asc(" "), buffer(5))
+        Assert.AreEqual(Asc("S"), buffer(6))
     End Sub
 
     <Test(), Ignore()>

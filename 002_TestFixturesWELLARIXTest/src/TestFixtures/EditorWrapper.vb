@@ -27,8 +27,7 @@ Public Class EditorWrapper
     Private programName As String
 
     ''' <summary>
-    ''' Failures are only logged; msGuiApplication stays Nothing if either step fails, and later
-    ''' calls through it will throw.
+    ''' Failures are logged and thrown on, so the first use of the class fails with their cause.
     ''' </summary>
     Shared Sub New()
         Dim wmgr As Object
@@ -38,12 +37,14 @@ Public Class EditorWrapper
         Catch e As Exception
             Console.Error.WriteLine(e.ToString())
             Console.Error.WriteLine("Could not connect to SAPlogon process. Did you start it?")
+            Throw
         End Try
         Try
             msGuiApplication = wmgr.GetScriptingEngine()
         Catch e As Exception
             Console.Error.WriteLine(e.ToString())
             Console.Error.WriteLine("Could not access GuiApplication. Maybe Scripting is disabled?")
+            Throw
         End Try
     End Sub
 
@@ -67,6 +68,7 @@ Public Class EditorWrapper
             Catch e As Exception
                 Console.Error.WriteLine(e.ToString())
                 Console.Error.WriteLine("Could not create connection. Check if Saplogon 'B20 [PUBLIC]' entry exists")
+                Throw
             End Try
             mGuiSession = newCon.Children(0)
             ' User stays empty until logon completes; poll every 500 ms before sending the

@@ -301,58 +301,63 @@ Namespace Undo
 	<Test()> Public Sub UndoAutoCorrect()
 		Dim defaultAutoCorrect As Boolean = editorTester.AutoCorrectEnabled
 		If Not defaultAutoCorrect Then editorTester.SetAutoCorrect(True)
-		editorTester.SetSelectionPosInLine(9, 1)
-		'ascii for "amke eles iu iwth" 
-		'wrong word at wrong word and wrong word at end of line
-		editorTester.MockCharPress(97)
-		editorTester.MockCharPress(109)
-		editorTester.MockCharPress(107)
-		editorTester.MockCharPress(101)
-		editorTester.MockCharPress(32) 'make
-		editorTester.MockCharPress(101)
-		editorTester.MockCharPress(108)
-		editorTester.MockCharPress(101)
-		editorTester.MockCharPress(115)
-		editorTester.MockCharPress(32) 'else 
-		editorTester.MockCharPress(105)
-		editorTester.MockCharPress(117)
-		editorTester.MockCharPress(32) 'iu  
-		editorTester.MockCharPress(105)
-		editorTester.MockCharPress(119)
-		editorTester.MockCharPress(116)
-		editorTester.MockCharPress(104)
-		editorTester.MockCharPress(32) 'iwth 
-		Assert.AreEqual("make else i with ", editorTester.GetLineText(9))
+		Try
+			editorTester.SetSelectionPosInLine(9, 1)
+			'ascii for "amke eles iu iwth" 
+			'wrong word at wrong word and wrong word at end of line
+			editorTester.MockCharPress(97)
+			editorTester.MockCharPress(109)
+			editorTester.MockCharPress(107)
+			editorTester.MockCharPress(101)
+			editorTester.MockCharPress(32) 'make
+			editorTester.MockCharPress(101)
+			editorTester.MockCharPress(108)
+			editorTester.MockCharPress(101)
+			editorTester.MockCharPress(115)
+			editorTester.MockCharPress(32) 'else 
+			editorTester.MockCharPress(105)
+			editorTester.MockCharPress(117)
+			editorTester.MockCharPress(32) 'iu  
+			editorTester.MockCharPress(105)
+			editorTester.MockCharPress(119)
+			editorTester.MockCharPress(116)
+			editorTester.MockCharPress(104)
+			editorTester.MockCharPress(32) 'iwth 
+			Assert.AreEqual("make else i with ", editorTester.GetLineText(9))
 
-		' The first undo reverts only the last correction. After that, each space is one step, and
-		' each earlier correction is undone together with the word typed right after it: "make
-		' else i iwth" becomes "make else iu " in one step.
-		editorTester.Undo(-1) 'revert back to wrong word at end of line
-		Assert.AreEqual("make else i iwth ", editorTester.GetLineText(9))
+			' The first undo reverts only the last correction. After that, each space is one step, and
+			' each earlier correction is undone together with the word typed right after it: "make
+			' else i iwth" becomes "make else iu " in one step.
+			editorTester.Undo(-1) 'revert back to wrong word at end of line
+			Assert.AreEqual("make else i iwth ", editorTester.GetLineText(9))
 
-		editorTester.Undo(-1) 'revert back to wrong word at end of line(remove space)
-		Assert.AreEqual("make else i iwth", editorTester.GetLineText(9))
+			editorTester.Undo(-1) 'revert back to wrong word at end of line(remove space)
+			Assert.AreEqual("make else i iwth", editorTester.GetLineText(9))
 
-		editorTester.Undo(-1) 'revert back to wrong word at middle of line
-		Assert.AreEqual("make else iu ", editorTester.GetLineText(9))
+			editorTester.Undo(-1) 'revert back to wrong word at middle of line
+			Assert.AreEqual("make else iu ", editorTester.GetLineText(9))
 
-		editorTester.Undo(-1) 'revert back to wrong word at middle of line(remove the space)
-		Assert.AreEqual("make else iu", editorTester.GetLineText(9))
+			editorTester.Undo(-1) 'revert back to wrong word at middle of line(remove the space)
+			Assert.AreEqual("make else iu", editorTester.GetLineText(9))
 
-		editorTester.Undo(-1) 'remove e
-		Assert.AreEqual("make eles ", editorTester.GetLineText(9))
+			editorTester.Undo(-1) 'remove e
+			Assert.AreEqual("make eles ", editorTester.GetLineText(9))
 
-		editorTester.Undo(-1) 'revert back to typing
-		Assert.AreEqual("make eles", editorTester.GetLineText(9))
+			editorTester.Undo(-1) 'revert back to typing
+			Assert.AreEqual("make eles", editorTester.GetLineText(9))
 
-		editorTester.Undo(-1) 'remove m
-		Assert.AreEqual("amke ", editorTester.GetLineText(9))
+			editorTester.Undo(-1) 'remove m
+			Assert.AreEqual("amke ", editorTester.GetLineText(9))
 
-		editorTester.Undo(-1) 'revert back to typing
-		Assert.AreEqual("amke", editorTester.GetLineText(9))
+			editorTester.Undo(-1) 'revert back to typing
+			Assert.AreEqual("amke", editorTester.GetLineText(9))
 
-		editorTester.Undo(-1) 'ready for another test case, revert back to normal
-		Assert.AreEqual("", editorTester.GetLineText(9))
+			editorTester.Undo(-1) 'ready for another test case, revert back to normal
+			Assert.AreEqual("", editorTester.GetLineText(9))
+		Finally
+			'Turn AutoCorrect OFF if initially OFF.
+			If Not defaultAutoCorrect Then editorTester.SetAutoCorrect(False)
+		End Try
 	End Sub
 	<Test()> Public Sub UndoCorrectCaps()
 		Dim defaultCorrectCaps As Boolean = editorTester.CorrectCapsEnabled
@@ -372,7 +377,7 @@ Namespace Undo
 		' The settings are put back before undoing, so the correction recorded while caps
 		' correction was on is undone after the option is off.
 		If Not defaultCorrectCaps Then editorTester.SetCorrectCaps(False)
-		If defaultCapsLock And (Not My.Computer.Keyboard.CapsLock) Then editorTester.ToggleCapsLock()
+		If (Not defaultCapsLock) And My.Computer.Keyboard.CapsLock Then editorTester.ToggleCapsLock()
 		editorTester.Undo(-1) 'undo hitting space, 
 		Assert.AreEqual("cAPS ", editorTester.GetLineText(9))
 		editorTester.Undo(-1)
@@ -540,8 +545,8 @@ Namespace Undo
 	<Test()> Public Sub UndoTranspose()
 		editorTester.SetSelectionPosInLine(12, 1)
 		editorTester.TransposeLine
-		' TransposeLine swaps the cursor line with the one above it. Only the second swap is
-		' undone below; the first stays in the text.
+		' TransposeLine swaps the cursor line with the one above it. Both swaps are undone below,
+		' the second first.
 		Assert.AreEqual("type-pools cndp.", editorTester.GetLineText(11))
 		editorTester.SetSelectionPosInLine(10, 1)
 		editorTester.TransposeLine
@@ -550,6 +555,7 @@ Namespace Undo
 		editorTester.Undo(-1)
 		Assert.AreEqual("", editorTester.GetLineText(9))
 		Assert.AreEqual("type-pools ole2.", editorTester.GetLineText(10))
+		editorTester.Undo(-1)
 	End Sub
 
 	<Test()> Public Sub UndoDuplicate()
