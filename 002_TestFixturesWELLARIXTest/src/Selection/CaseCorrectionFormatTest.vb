@@ -51,7 +51,7 @@ Public Sub Init()
     <Test()> _
     Public Sub TextLowerToKeywordLower()
         Dim testString As String
-        editorTester.SetCaseCorrection(4)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordLower)
         ' Both editor lines are formatted in one pass. Each line is then selected on its own so
         ' that each assertion checks a single line. Columns 1 to 255 are meant to take in the
         ' whole line; the asserted strings are far shorter than that.
@@ -71,7 +71,7 @@ Public Sub Init()
     <Test()> _
     Public Sub TextLowerToTextUpper()
         Dim testString As String
-        editorTester.SetCaseCorrection(2)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
         editorTester.SelectRange(363, 1, 363, 255)
@@ -86,7 +86,7 @@ Public Sub Init()
     <Test()> _
         Public Sub TextLowerToTextLower()
         Dim testString As String
-        editorTester.SetCaseCorrection(1)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextLower)
         ' textLower
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
@@ -102,13 +102,13 @@ Public Sub Init()
     <Test()> _
         Public Sub TextLowerToAsTyped()
         Dim testString As String
-        editorTester.SetCaseCorrection(0)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextAsTyped)
         ' textLower
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
         editorTester.SelectRange(363, 1, 363, 255)
         testString = editorTester.GetSelectedText
-        ' Mode 0 leaves the lines as the document holds them, which shows the source text is lower
+        ' As typed leaves the lines as the document holds them, which shows the source text is lower
         ' case before any formatting.
         Assert.AreEqual("      append '/* XPM */'              to xpm_tab.", testString)
 
@@ -121,7 +121,7 @@ Public Sub Init()
     <Test()> _
         Public Sub TextLowerToKeywordUpper()
         Dim testString As String
-        editorTester.SetCaseCorrection(3)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
         editorTester.SelectRange(363, 1, 363, 255)
@@ -135,13 +135,14 @@ Public Sub Init()
     <Test()> _
         Public Sub TextUpperToKeywordLower()
         Dim testString As String
-        ' The first pass with mode 2 puts the lines in upper case. The second pass then shows how
-        ' mode 4 treats upper-case input, and the result matches the one from lower-case input.
-        editorTester.SetCaseCorrection(2)
+        ' The first pass with text upper puts the lines in upper case. The second pass then shows
+        ' how keyword lower treats upper-case input, and the result matches the one from lower-case
+        ' input.
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
-        editorTester.SetCaseCorrection(4)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordLower)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
@@ -157,11 +158,11 @@ Public Sub Init()
     <Test()> _
         Public Sub TextUpperToKeywordUpper()
         Dim testString As String
-        editorTester.SetCaseCorrection(2)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
-        editorTester.SetCaseCorrection(3)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
@@ -177,12 +178,12 @@ Public Sub Init()
     <Test()> _
         Public Sub TextUpperToTextUpper()
         Dim testString As String
-        editorTester.SetCaseCorrection(2)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
         ' Formatting twice with the same mode changes nothing further.
-        editorTester.SetCaseCorrection(2)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
@@ -199,13 +200,13 @@ Public Sub Init()
     <Test()> _
         Public Sub TextUpperToTextAsTyped()
         Dim testString As String
-        editorTester.SetCaseCorrection(2)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
-        ' Mode 0 does not bring back the earlier case. Text upper-cased by the first pass stays
+        ' As typed does not bring back the earlier case. Text upper-cased by the first pass stays
         ' upper case.
-        editorTester.SetCaseCorrection(0)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextAsTyped)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
@@ -221,11 +222,11 @@ Public Sub Init()
     <Test()> _
         Public Sub TextUpperToTextLower()
         Dim testString As String
-        editorTester.SetCaseCorrection(2)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
-        editorTester.SetCaseCorrection(1)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextLower)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
@@ -243,13 +244,13 @@ Public Sub Init()
     <Test()> _
     Public Sub KeywordUpperToKeywordLower()
         Dim testString As String
-        ' After mode 3, keywords are upper case and other words lower case. The second pass must
+        ' After keyword upper, keywords are upper case and other words lower case. The second pass must
         ' swap both groups.
-        editorTester.SetCaseCorrection(3)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
-        editorTester.SetCaseCorrection(4)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordLower)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
@@ -265,11 +266,11 @@ Public Sub Init()
     <Test()> _
         Public Sub KeywordUpperToKeywordUpper()
         Dim testString As String
-        editorTester.SetCaseCorrection(3)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
-        editorTester.SetCaseCorrection(3)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
@@ -285,11 +286,11 @@ Public Sub Init()
     <Test()> _
         Public Sub KeywordUpperToTextUpper()
         Dim testString As String
-        editorTester.SetCaseCorrection(3)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
-        editorTester.SetCaseCorrection(2)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
@@ -305,11 +306,11 @@ Public Sub Init()
     <Test()> _
         Public Sub KeywordUpperToTextAsTyped()
         Dim testString As String
-        editorTester.SetCaseCorrection(3)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
-        editorTester.SetCaseCorrection(0)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextAsTyped)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
@@ -325,11 +326,11 @@ Public Sub Init()
     <Test()> _
         Public Sub KeywordUpperToTextLower()
         Dim testString As String
-        editorTester.SetCaseCorrection(3)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
-        editorTester.SetCaseCorrection(1)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextLower)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
@@ -345,11 +346,11 @@ Public Sub Init()
     <Test()> _
         Public Sub KeywordLowerToKeywordLower()
         Dim testString As String
-        editorTester.SetCaseCorrection(4)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordLower)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
-        editorTester.SetCaseCorrection(4)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordLower)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
@@ -365,11 +366,11 @@ Public Sub Init()
     <Test()> _
         Public Sub KeywordLowerToKeywordUpper()
         Dim testString As String
-        editorTester.SetCaseCorrection(4)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordLower)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
-        editorTester.SetCaseCorrection(3)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
@@ -385,11 +386,11 @@ Public Sub Init()
     <Test()> _
         Public Sub KeywordLowerToTextUpper()
         Dim testString As String
-        editorTester.SetCaseCorrection(4)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordLower)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
-        editorTester.SetCaseCorrection(2)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextUpper)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
@@ -405,11 +406,11 @@ Public Sub Init()
     <Test()> _
         Public Sub KeywordLowerToTextAsTyped()
         Dim testString As String
-        editorTester.SetCaseCorrection(4)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordLower)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
-        editorTester.SetCaseCorrection(0)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextAsTyped)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
@@ -425,11 +426,11 @@ Public Sub Init()
     <Test()> _
         Public Sub KeywordLowerToTextLower()
         Dim testString As String
-        editorTester.SetCaseCorrection(4)
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordLower)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
-        editorTester.SetCaseCorrection(1)
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextLower)
         editorTester.SelectRange(363, 1, 364, 255)
         editorTester.FormatSelectedLines()
 
@@ -445,14 +446,15 @@ Public Sub Init()
 
 #Region "Region CaseCorrectionHintTest"
     ''' <summary>
-    ''' Hints are cased differently from formatting. Under 1 and 2 a non-keyword hint follows the
-    ''' mode. Under 3 and 4 it keeps the case of the typed characters, whereas formatting under mode
-    ''' 4 upper-cases non-keywords. A keyword hint is lower case under 1 and 4 and upper case under
-    ''' 2 and 3.
+    ''' Hints are cased differently from formatting. Under text lower and text upper a non-keyword
+    ''' hint follows the mode. Under keyword upper and keyword lower it keeps the case of the typed
+    ''' characters, whereas formatting under keyword lower upper-cases non-keywords. A keyword hint
+    ''' is lower case under text lower and keyword lower and upper case under text upper and
+    ''' keyword upper.
     ''' </summary>
     <Test()> _
     Public Sub NonKeywordHintTextUpper()
-        editorTester.SetCaseCorrection(2) 'TextUpper  
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextUpper)
         editorTester.SetSelectionPosInLine(9, 1)
         editorTester.MockCharPress(120)
         editorTester.MockCharPress(112)
@@ -465,7 +467,7 @@ Public Sub Init()
     <Test()> _
         Public Sub NonKeywordHintTextLower()
         Dim testString As String
-        editorTester.SetCaseCorrection(1) 'TextLower  
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextLower)
         editorTester.SetSelectionPosInLine(9, 1)
         editorTester.MockCharPress(120)
         editorTester.MockCharPress(112)
@@ -477,7 +479,7 @@ Public Sub Init()
     <Test()> _
     Public Sub LCTypedNonKeywordHintKeywordLower()
         Dim testString As String
-        editorTester.SetCaseCorrection(4) 'KeywordLower
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordLower)
         editorTester.SetSelectionPosInLine(9, 1)
         editorTester.MockCharPress(120)
         editorTester.MockCharPress(112)
@@ -489,7 +491,7 @@ Public Sub Init()
     <Test()> _
         Public Sub UCTypedNonKeywordHintKeywordLower()
         Dim testString As String
-        editorTester.SetCaseCorrection(4) 'KeywordLower
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordLower)
         editorTester.SetSelectionPosInLine(9, 1)
         ' The presses here and those in LCTypedNonKeywordHintKeywordLower are expected to give the
         ' same hint in opposite case under the same mode.
@@ -503,7 +505,7 @@ Public Sub Init()
     <Test()> _
        Public Sub LCTypedNonKeywordHintKeywordUpper()
         Dim testString As String
-        editorTester.SetCaseCorrection(3) 'KeywordUpper
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
         editorTester.SetSelectionPosInLine(9, 1)
         editorTester.MockCharPress(120)
         editorTester.MockCharPress(112)
@@ -515,7 +517,7 @@ Public Sub Init()
     <Test()> _
         Public Sub UCTypedNonKeywordHintKeywordUpper()
         Dim testString As String
-        editorTester.SetCaseCorrection(3) 'KeywordUpper
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
         editorTester.SetSelectionPosInLine(9, 1)
         editorTester.MockCharPress(88)
         editorTester.MockCharPress(80)
@@ -527,7 +529,7 @@ Public Sub Init()
     <Test()> _
     Public Sub KeywordHintKeywordLower()
         Dim testString As String
-        editorTester.SetCaseCorrection(4) 'KeywordLower
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordLower)
         editorTester.SetSelectionPosInLine(9, 1)
         ' Three presses are expected to narrow the hint to the keyword alone.
         editorTester.MockCharPress(99)
@@ -541,7 +543,7 @@ Public Sub Init()
     <Test()> _
         Public Sub KeywordHintKeywordUpper()
         Dim testString As String
-        editorTester.SetCaseCorrection(3) 'KeywordUpper
+        editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
         editorTester.SetSelectionPosInLine(9, 1)
         editorTester.MockCharPress(99)
         editorTester.MockCharPress(108)
@@ -554,7 +556,7 @@ Public Sub Init()
     <Test()> _
         Public Sub KeywordHintTextLower()
         Dim testString As String
-        editorTester.SetCaseCorrection(1) 'TextLower
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextLower)
         editorTester.SetSelectionPosInLine(9, 1)
         editorTester.MockCharPress(99)
         editorTester.MockCharPress(108)
@@ -567,7 +569,7 @@ Public Sub Init()
     <Test()> _
         Public Sub KeywordHintTextUpper()
         Dim testString As String
-        editorTester.SetCaseCorrection(2) 'TextUpper
+        editorTester.SetCaseCorrection(EditorWrapper.ecTextUpper)
         editorTester.SetSelectionPosInLine(9, 1)
         editorTester.MockCharPress(99)
         editorTester.MockCharPress(108)

@@ -22,7 +22,7 @@ Namespace Selection
 		Dim caseSetting As Integer
 		
 		''' <summary>
-		''' These values are passed to both SetOperandCase and SetCaseCorrection.
+		''' These values are passed to SetOperandCase.
 		''' </summary>
 		Const AsTyped  As Integer = 0
 		Const UpperCase As Integer = 1
@@ -31,9 +31,9 @@ Namespace Selection
 		<TestFixtureSetUp()> Public Sub FixtureInit
 			editorTester = EditorWrapper.GetInstance.GetEditorControl
 			caseSetting = editorTester.GetCaseCorrection()
-			' All tests run with case correction at -1; tests that change it put back the value
+			' All tests run with case correction unassigned; tests that change it put back the value
 			' they read, which is this one.
-			editorTester.SetCaseCorrection( -1 )
+			editorTester.SetCaseCorrection(EditorWrapper.ecUnassigned)
 		End Sub
 		
 		<TestFixtureTearDown()> Public Sub FixtureDeInit
@@ -129,7 +129,7 @@ Namespace Selection
 			casecorrection = editorTester.GetCaseCorrection()
 			' This first pass only sets the starting case of the two lines; its result is not
 			' asserted.
-			editorTester.SetCaseCorrection(LowerCase)
+			editorTester.SetCaseCorrection(EditorWrapper.ecTextUpper)
 			editorTester.SelectRange(363,1,364,255)
 			editorTester.FormatSelectedLines
 			' Restored before the second pass, so the operand case setting is the only thing that
@@ -157,7 +157,7 @@ Namespace Selection
 			Dim casecorrection
 			
 			casecorrection = editorTester.GetCaseCorrection()
-			editorTester.SetCaseCorrection(LowerCase)
+			editorTester.SetCaseCorrection(EditorWrapper.ecTextUpper)
 			editorTester.SelectRange(363,1,364,255)
 			editorTester.FormatSelectedLines
 			editorTester.SetCaseCorrection(casecorrection)
@@ -181,7 +181,7 @@ Namespace Selection
 			Dim casecorrection
 			
 			casecorrection = editorTester.GetCaseCorrection()
-			editorTester.SetCaseCorrection(LowerCase)
+			editorTester.SetCaseCorrection(EditorWrapper.ecTextUpper)
 			editorTester.SelectRange(363,1,364,255)
 			editorTester.FormatSelectedLines
 			editorTester.SetCaseCorrection(casecorrection)
@@ -205,7 +205,7 @@ Namespace Selection
 			Dim casecorrection
 			
 			casecorrection = editorTester.GetCaseCorrection()
-			editorTester.SetCaseCorrection(3)
+			editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
 			editorTester.SelectRange(363,1,364,255)
 			editorTester.FormatSelectedLines
 			editorTester.SetCaseCorrection(casecorrection)
@@ -229,7 +229,7 @@ Namespace Selection
 			Dim casecorrection
 			
 			casecorrection = editorTester.GetCaseCorrection()
-			editorTester.SetCaseCorrection(3)
+			editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
 			editorTester.SelectRange(363,1,364,255)
 			editorTester.FormatSelectedLines
 			editorTester.SetCaseCorrection(casecorrection)
@@ -255,7 +255,7 @@ Namespace Selection
 			Dim casecorrection
 			
 			casecorrection = editorTester.GetCaseCorrection()
-			editorTester.SetCaseCorrection(3)
+			editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
 			editorTester.SelectRange(363,1,364,255)
 			editorTester.FormatSelectedLines
 			editorTester.SetCaseCorrection(casecorrection)
@@ -279,7 +279,7 @@ Namespace Selection
 			Dim casecorrection
 			
 			casecorrection = editorTester.GetCaseCorrection()
-			editorTester.SetCaseCorrection(4)
+			editorTester.SetCaseCorrection(EditorWrapper.ecKeywordLower)
 			editorTester.SelectRange(363,1,364,255)
 			editorTester.FormatSelectedLines
 			editorTester.SetCaseCorrection(casecorrection)
@@ -304,7 +304,7 @@ Namespace Selection
 			Dim casecorrection
 			
 			casecorrection = editorTester.GetCaseCorrection()
-			editorTester.SetCaseCorrection(4)
+			editorTester.SetCaseCorrection(EditorWrapper.ecKeywordLower)
 			editorTester.SelectRange(363,1,364,255)
 			editorTester.FormatSelectedLines
 			editorTester.SetCaseCorrection(casecorrection)
@@ -328,7 +328,7 @@ Namespace Selection
 			Dim casecorrection
 			
 			casecorrection = editorTester.GetCaseCorrection()
-			editorTester.SetCaseCorrection(4)
+			editorTester.SetCaseCorrection(EditorWrapper.ecKeywordLower)
 			editorTester.SelectRange(363,1,364,255)
 			editorTester.FormatSelectedLines
 			editorTester.SetCaseCorrection(casecorrection)

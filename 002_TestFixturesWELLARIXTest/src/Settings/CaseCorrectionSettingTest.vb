@@ -34,43 +34,42 @@ Public Class CaseCorrectionSettingTest
 	Public Sub UnassignedCaseSetting()
 		editorTester.SetCaseCorrectionFromString(My.Resources.unassigned)
 		Dim realcaseCorrection As Integer = editorTester.GetCaseCorrection
-		NUnit.Framework.Assert.AreEqual(-1, realcaseCorrection)
+		NUnit.Framework.Assert.AreEqual(EditorWrapper.ecUnassigned, realcaseCorrection)
 	End Sub
 
 	<NUnit.Framework.Test()> _
 	Public Sub TextLowerCaseSetting()
 		editorTester.SetCaseCorrectionFromString(My.Resources.text_lower)
 		Dim realcaseCorrection As Integer = editorTester.GetCaseCorrection
-		NUnit.Framework.Assert.AreEqual(1, realcaseCorrection)
+		NUnit.Framework.Assert.AreEqual(EditorWrapper.ecTextLower, realcaseCorrection)
 	End Sub
 
 	<NUnit.Framework.Test()> _
 	Public Sub TextUpperCaseSetting()
 		editorTester.SetCaseCorrectionFromString(My.Resources.text_upper)
 		Dim realcaseCorrection As Integer = editorTester.GetCaseCorrection
-		NUnit.Framework.Assert.AreEqual(2, realcaseCorrection)
+		NUnit.Framework.Assert.AreEqual(EditorWrapper.ecTextUpper, realcaseCorrection)
 	End Sub
 
 	<NUnit.Framework.Test()> _
 	Public Sub KeywordLowerCaseSetting()
 		editorTester.SetCaseCorrectionFromString(My.Resources.keyword_lower)
 		Dim realcaseCorrection As Integer = editorTester.GetCaseCorrection
-		' Keyword lower expects 4 and keyword upper 3, the reverse of the text pair's order.
-		NUnit.Framework.Assert.AreEqual(4, realcaseCorrection)
+		NUnit.Framework.Assert.AreEqual(EditorWrapper.ecKeywordLower, realcaseCorrection)
 	End Sub
 
 	<NUnit.Framework.Test()> _
 	Public Sub KeywordUpperCaseSetting()
 		editorTester.SetCaseCorrectionFromString(My.Resources.keyword_upper)
 		Dim realcaseCorrection As Integer = editorTester.GetCaseCorrection
-		NUnit.Framework.Assert.AreEqual(3, realcaseCorrection)
+		NUnit.Framework.Assert.AreEqual(EditorWrapper.ecKeywordUpper, realcaseCorrection)
 	End Sub
 
 	<NUnit.Framework.Test()> _
 	Public Sub AsTypedCaseSetting()
 		editorTester.SetCaseCorrectionFromString(My.Resources.as_typed)
 		Dim realcaseCorrection As Integer = editorTester.GetCaseCorrection
-		NUnit.Framework.Assert.AreEqual(0, realcaseCorrection)
+		NUnit.Framework.Assert.AreEqual(EditorWrapper.ecTextAsTyped, realcaseCorrection)
 	End Sub
 End Class
 End Namespace

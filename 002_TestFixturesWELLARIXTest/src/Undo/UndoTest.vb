@@ -34,9 +34,9 @@ Namespace Undo
 	<SetUp()> Public Sub Init()
 		'save before test the settings for casesetting
 		caseSetting = editorTester.GetCaseCorrection
-		' Every test runs in case-correction mode 3 whatever the user had; SetUp records the old
+		' Every test runs in keyword upper case correction whatever the user had; SetUp records the old
 		' mode and TearDown puts it back.
-		editorTester.SetCaseCorrection(3)
+		editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
 		Thread.Sleep(500)
 	End Sub
 	<TearDown()> Public Sub DeInt()
