@@ -51,7 +51,7 @@ Public Class CodeCompletionIndentTest
         editorTester.SetSelectedAutoComplete(0)
 
         ' 13 is the carriage return, so this simulates pressing Enter to accept the completion.
-        editorTester.MockCharPress(13)
+        editorTester.MockCharPress(Keys.Enter)
 
         '-- check change in indent
         editorTester.SelectRange(20, 6, 20, 255)
@@ -72,7 +72,7 @@ Public Class CodeCompletionIndentTest
 
         editorTester.SetSelectedAutoComplete(0)
 
-        editorTester.MockCharPress(13)
+        editorTester.MockCharPress(Keys.Enter)
 
         editorTester.SelectRange(17, 6, 17, 255)
         lineText = editorTester.GetSelectedText
@@ -92,7 +92,7 @@ Public Class CodeCompletionIndentTest
         editorTester.SetSelectionPosInLine(19, 45)
         editorTester.AutoComplete()
 
-        editorTester.MockCharPress(13)
+        editorTester.MockCharPress(Keys.Enter)
 
         editorTester.SelectRange(20, 6, 20, 255)
         ' With an incomplete preceding statement, nothing is expected from column 6 onward.
@@ -110,7 +110,7 @@ Public Class CodeCompletionIndentTest
 
         editorTester.SetSelectionPosInLine(19, 45)
         editorTester.AutoComplete()
-        editorTester.MockCharPress(13)
+        editorTester.MockCharPress(Keys.Enter)
 
 
         editorTester.SelectRange(20, 6, 20, 255)
@@ -124,7 +124,7 @@ Public Class CodeCompletionIndentTest
 
         editorTester.SetSelectionPosInLine(22, 10)
         editorTester.AutoComplete()
-        editorTester.MockCharPress(13)
+        editorTester.MockCharPress(Keys.Enter)
 
         Dim testtext As String = "perform MYSUBROUTINE"
         Assert.AreEqual(testtext, editorTester.GetLineText(22))
@@ -132,7 +132,7 @@ Public Class CodeCompletionIndentTest
         ' "perform MYSUBROUTINE" is 20 characters, so column 21 is just after the name.
         editorTester.SetSelectionPosInLine(22, 21)
         editorTester.AutoComplete()
-        editorTester.MockCharPress(13)
+        editorTester.MockCharPress(Keys.Enter)
 
 
         '-- check change in indent

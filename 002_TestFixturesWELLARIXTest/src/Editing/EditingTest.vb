@@ -246,7 +246,7 @@ Namespace Editing
             editorTester.MoveCursorLineUp()
             ' Opens a new line so that "do" is typed on its own line. The Case and While tests
             ' type on the existing line instead.
-            editorTester.MockCharPress(13) 'ENTER
+            editorTester.MockCharPress(Keys.Enter)
             Thread.Sleep(200)
             editorTester.MockCharPress(100)
             editorTester.MockCharPress(111)

@@ -106,7 +106,6 @@ Public Class EditorWrapper
 
     Private Function CreateEditorSession(ByVal progName As String, ByVal ro As Boolean, ByVal fileResource As Byte()) As Boolean
         Dim result As Boolean = False
-        Dim sapSession = mGuiSession
         ' Transfer program name.
         mGuiSession.findById("wnd[0]/usr/ctxtRS38M-PROGRAMM").Text = progName
         If (ro) Then

@@ -39,7 +39,7 @@ Namespace Undo
 		editorTester.SetCaseCorrection(EditorWrapper.ecKeywordUpper)
 		Thread.Sleep(500)
 	End Sub
-	<TearDown()> Public Sub DeInt()
+	<TearDown()> Public Sub DeInit()
 		editorTester.SetCaseCorrection(caseSetting)
 	End Sub
 
@@ -159,7 +159,7 @@ Namespace Undo
 		Try
 			Dim posStartRow, posStartCol As Integer
 			editorTester.SetSelectionPosInLine(18, 53)
-			editorTester.MockCharPress(13)
+			editorTester.MockCharPress(Keys.Enter)
 			posStartRow = editorTester.GetCursorLinePosition
 			posStartCol = editorTester.GetCursorColumnPosition
 			Assert.AreEqual(19, posStartRow)
@@ -170,7 +170,7 @@ Namespace Undo
 			Assert.AreEqual(18, posStartRow)
 			Assert.AreEqual(53, posStartCol)
 			editorTester.SetSelectionPosInLine(27, 36)
-			editorTester.MockCharPress(13)
+			editorTester.MockCharPress(Keys.Enter)
 			posStartRow = editorTester.GetCursorLinePosition
 			posStartCol = editorTester.GetCursorColumnPosition
 			Assert.AreEqual(28, posStartRow)
@@ -197,7 +197,7 @@ Namespace Undo
 		editorTester.SetSelectionPosInLine(19, 2)
 		' Accepting the completion with Enter is undone in one step, leaving the typed "d".
 		editorTester.AutoComplete
-		editorTester.MockCharPress(13)
+		editorTester.MockCharPress(Keys.Enter)
 		editorTester.Undo(-1)
 		Assert.AreEqual("d", editorTester.GetLineText(19))
 		editorTester.Undo(-1)
