@@ -57,7 +57,7 @@ namespace FenmeRex
                     if (strRegTag.Length <= 3 || strRegTag == "000")
                     {
                         stdin = "error";
-                        return new string(stdin.ToCharArray());
+                        return stdin;
                     }
                     // Example: tag "1221234" gives nTag 12, nCount 2 and strTag "1212". A
                     // non-digit here throws outside the try block.
@@ -87,14 +87,14 @@ namespace FenmeRex
                         // Only processes in this session are matched. If none exist, indexing [0]
                         // throws and the result is "error". If several exist, the first one
                         // returned is used.
-                        Process[] FenmeRexlist = Process.GetProcessesByName(strArrayProcessNames[count - 1]).Where(p => p.SessionId == currentSessionID).ToArray();
+                        Process[] processList = Process.GetProcessesByName(strArrayProcessNames[count - 1]).Where(p => p.SessionId == currentSessionID).ToArray();
 
-                        pipeName = "SAPExtNamedPipeEx" + FenmeRexlist[0].Id.ToString() + strTag;
+                        pipeName = "SAPExtNamedPipeEx" + processList[0].Id.ToString() + strTag;
                     }
                     catch (Exception)
                     {
                         stdin = "error";
-                        return new string(stdin.ToCharArray());
+                        return stdin;
                     }
 
                     // The pipe name must match the server's exactly: the prefix, the process id,
@@ -126,7 +126,7 @@ namespace FenmeRex
                     key.SetValue("SAPHelperExTag", "000");
                 }
             }
-            return stdin == null ? null : new string(stdin.ToCharArray());
+            return stdin;
         }
         #endregion
         #region Framing and sending an Error to the client
